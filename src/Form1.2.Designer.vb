@@ -1,0 +1,57 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents PrintPreviewDialog1 As System.Windows.Forms.PrintPreviewDialog
+    Friend WithEvents lblHeader As System.Windows.Forms.Label
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents FilesCheckedList As System.Windows.Forms.CheckedListBox
+    Friend WithEvents AxAcroPDF1 As AxAcroPDFLib.AxAcroPDF
+    Friend WithEvents PicBoxPanel As System.Windows.Forms.Panel
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents DgView As System.Windows.Forms.DataGridView
+    Friend WithEvents lblFromOpenDate As System.Windows.Forms.Label
+    Friend WithEvents lblToOpenDate As System.Windows.Forms.Label
+    Friend WithEvents lblImporterCode As System.Windows.Forms.Label
+    Friend WithEvents txtImporterCode As System.Windows.Forms.TextBox
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents FromOpenDateTime As System.Windows.Forms.DateTimePicker
+    Friend WithEvents ToOpenDateTimePicker As System.Windows.Forms.DateTimePicker
+    Friend WithEvents btnSearch As System.Windows.Forms.Button
+    Friend WithEvents txtImporterName As System.Windows.Forms.TextBox
+    Friend WithEvents lblAttachFile As System.Windows.Forms.Label
+    Friend WithEvents DgViewAttachment As System.Windows.Forms.DataGridView
+    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
+    Friend WithEvents lblDepartment As System.Windows.Forms.Label
+    Friend WithEvents cmbDepartment As System.Windows.Forms.ComboBox
+    Friend WithEvents btnPrevPage As System.Windows.Forms.Button
+    Friend WithEvents btnNextPage As System.Windows.Forms.Button
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents lblFile As System.Windows.Forms.Label
+    Friend WithEvents ShipmentNumber As System.Windows.Forms.TextBox
+    Friend WithEvents lblAWB As System.Windows.Forms.Label
+    Friend WithEvents WaybillNumber As System.Windows.Forms.TextBox
+    Friend WithEvents btnUploadFiles As System.Windows.Forms.Button
+    Friend WithEvents lblSplitFrom As System.Windows.Forms.Label
+    Friend WithEvents lblSplitTo As System.Windows.Forms.Label
+    Friend WithEvents SplitNumFromPage As System.Windows.Forms.NumericUpDown
+    Friend WithEvents SplitNumToPage As System.Windows.Forms.NumericUpDown
+    Friend WithEvents PbFileMandIcon As System.Windows.Forms.PictureBox
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents lblDocType As System.Windows.Forms.Label
+    Friend WithEvents PbDocType As System.Windows.Forms.PictureBox
+    Friend WithEvents WinWordControl1 As WinWordControl.WinWordControl
+    Friend WithEvents cmbWbType As System.Windows.Forms.ComboBox
+    Friend WithEvents lblWBType As System.Windows.Forms.Label
+    Friend WithEvents bgw_SqlSearch As System.ComponentModel.BackgroundWorker
+    Friend WithEvents bgw_Open As System.ComponentModel.BackgroundWorker
+    Friend WithEvents cmb_printWith As System.Windows.Forms.ComboBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents txt_reference As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents tcDocType As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents DocTypeCheckedListCommon As System.Windows.Forms.CheckedListBox
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents DocTypeCheckedListAll As System.Windows.Forms.CheckedListBox
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+End Class
