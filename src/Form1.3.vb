@@ -473,7 +473,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs, Optional ByVal sShipmentNumber As String = "") Handles btnSearch.Click
+    Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs, Optional ByVal sShipmentNumber As String = "")
         Dim sSql As String = String.Empty
         Dim sSqlSelect As String
 

@@ -467,7 +467,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub btnNextPage_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPrevPage.MouseHover
+    Private Sub btnNextPage_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.MouseHover
         ToolTip1.SetToolTip(btnNextPage, "Next Page")
     End Sub
 
