@@ -1,9 +1,10 @@
 #!/usr/bin/env bash
 # Sourced by start.sh and test.sh: brings up what the program needs on this machine. PostgreSQL with
-# db/ loaded (database $OA_DB), the SQL Server stand-in on 127.0.0.1:14330, the WinRAR key in Mono's
+# db/ loaded (database $OA_DB), the SQL Server stand-in on 127.0.0.1:$OA_PORT, the WinRAR key in Mono's
 # registry, and the folders the settings name (under $OA_FOLDER).
 ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)
 OA_DB=${OA_DB:-outlookattachment}
+OA_PORT=${OA_PORT:-14330}
 OA_FOLDER=${OA_FOLDER:-$HOME/.outlookattachment/}
 export MONO_IOMAP=all USERNAME=${USERNAME:-$(id -un)}
 
@@ -23,13 +24,15 @@ if ! psql_admin "-tc \"SELECT 1 FROM pg_database WHERE datname = '$OA_DB'\"" | g
 fi
 PGPASSWORD=outlookattachment psql -h 127.0.0.1 -U outlookattachment -d "$OA_DB" -v ON_ERROR_STOP=1 -q \
     -v folder="$OA_FOLDER" -v jar="$ROOT/stubs/pdftools/bin/pdftools.jar" -f "$ROOT/db/data.sql" || return 1
-mkdir -p "$OA_FOLDER/Mail" "$OA_FOLDER/Split" "$OA_FOLDER/View/Attachments"
+# UnRAR starts WinRAR in the folder <AttachmentPath>\, which Windows reads as <AttachmentPath>; here
+# "\" is a name, so that folder is made inside it.
+mkdir -p "$OA_FOLDER/Mail/\\" "$OA_FOLDER/Split" "$OA_FOLDER/View/Attachments"
 
 # The SQL Server stand-in.
-if ! (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null; then
-    dotnet "$ROOT/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" 14330 \
-        "Host=127.0.0.1;Username=outlookattachment;Password=outlookattachment;Database=$OA_DB" > /tmp/sqlserver-stand-in.log 2>&1 &
-    for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
+if ! (exec 3<>/dev/tcp/127.0.0.1/$OA_PORT) 2>/dev/null; then
+    dotnet "$ROOT/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" "$OA_PORT" \
+        "Host=127.0.0.1;Username=outlookattachment;Password=outlookattachment;Database=$OA_DB;Pooling=false" > /tmp/sqlserver-stand-in-$OA_PORT.log 2>&1 &
+    for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$OA_PORT) 2>/dev/null && break; sleep 0.2; done
 fi
 
 # WinRAR's key, in the form UnRAR cuts the program's path out of.
