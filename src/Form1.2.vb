@@ -296,15 +296,15 @@ Partial Public Class Form1
 
                             'Uncheck Checked Items
                             If Me.tcDocType.SelectedTab.Text = "Common" Then
-                                For Each oRes In DocTypeCheckedListCommon.CheckedIndices
+                                For Each oRes In New Collections.ArrayList(DocTypeCheckedListCommon.CheckedIndices)
                                     DocTypeCheckedListCommon.SetItemCheckState(oRes, CheckState.Unchecked)
                                 Next
                             ElseIf Me.tcDocType.SelectedTab.Text = "All" Then
-                                For Each oRes In DocTypeCheckedListAll.CheckedIndices
+                                For Each oRes In New Collections.ArrayList(DocTypeCheckedListAll.CheckedIndices)
                                     DocTypeCheckedListAll.SetItemCheckState(oRes, CheckState.Unchecked)
                                 Next
                             Else
-                                For Each oRes In DocTypeCheckedListCustom.CheckedIndices
+                                For Each oRes In New Collections.ArrayList(DocTypeCheckedListCustom.CheckedIndices)
                                     DocTypeCheckedListCustom.SetItemCheckState(oRes, CheckState.Unchecked)
                                 Next
                             End If
@@ -357,15 +357,15 @@ Partial Public Class Form1
                         Me.sDocType = ""
                         'Uncheck Checked Items
                         If Me.tcDocType.SelectedTab.Text = "Common" Then
-                            For Each oRes In DocTypeCheckedListCommon.CheckedIndices
+                            For Each oRes In New Collections.ArrayList(DocTypeCheckedListCommon.CheckedIndices)
                                 DocTypeCheckedListCommon.SetItemCheckState(oRes, CheckState.Unchecked)
                             Next
                         ElseIf Me.tcDocType.SelectedTab.Text = "All" Then
-                            For Each oRes In DocTypeCheckedListAll.CheckedIndices
+                            For Each oRes In New Collections.ArrayList(DocTypeCheckedListAll.CheckedIndices)
                                 DocTypeCheckedListAll.SetItemCheckState(oRes, CheckState.Unchecked)
                             Next
                         Else
-                            For Each oRes In DocTypeCheckedListCustom.CheckedIndices
+                            For Each oRes In New Collections.ArrayList(DocTypeCheckedListCustom.CheckedIndices)
                                 DocTypeCheckedListCustom.SetItemCheckState(oRes, CheckState.Unchecked)
 
                             Next

@@ -443,15 +443,15 @@ Partial Public Class Form1
         Dim iIndexCustom As Integer
         If tcDocType.SelectedIndex >= 0 Then
             If tcDocType.SelectedTab.Text = "All" Then
-                For Each iIndex In DocTypeCheckedListAll.CheckedIndices
+                For Each iIndex In New Collections.ArrayList(DocTypeCheckedListAll.CheckedIndices)
                     DocTypeCheckedListAll.SetItemCheckState(iIndex, CheckState.Unchecked)
                 Next
             ElseIf tcDocType.SelectedTab.Text = "Common" Then
-                For Each iIndexComm In DocTypeCheckedListCommon.CheckedIndices
+                For Each iIndexComm In New Collections.ArrayList(DocTypeCheckedListCommon.CheckedIndices)
                     DocTypeCheckedListCommon.SetItemCheckState(iIndexComm, CheckState.Unchecked)
                 Next
             Else
-                For Each iIndexCustom In DocTypeCheckedListCustom.CheckedIndices
+                For Each iIndexCustom In New Collections.ArrayList(DocTypeCheckedListCustom.CheckedIndices)
                     DocTypeCheckedListCustom.SetItemCheckState(iIndexCustom, CheckState.Unchecked)
                 Next
             End If
@@ -473,7 +473,7 @@ Partial Public Class Form1
     ''' inserted, which keeps the tab order fixed.
     ''' </summary>
     Private Sub showTabpages(ByVal isAmilut As Boolean)
-        For Each tab As TabPage In tcDocType.TabPages
+        For Each tab As TabPage In New Collections.ArrayList(tcDocType.TabPages)
             tcDocType.TabPages.Remove(tab)
         Next
         If isAmilut Then

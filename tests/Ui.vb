@@ -25,23 +25,39 @@ Public Class Ui
         End Get
     End Property
 
-    ''' <summary>Runs body on an STA thread of its own, as the program's UI thread.</summary>
+    Private Shared ReadOnly work As New Concurrent.BlockingCollection(Of Action)
+    Private Shared uiThread As Thread
+
+    ''' <summary>
+    ''' Runs body on the one STA thread that serves as the program's UI thread for every test (Mono's
+    ''' Windows Forms posts background work's completion to the first UI thread).
+    ''' </summary>
     Public Shared Sub Run(ByVal body As Action(Of Ui))
+        If uiThread Is Nothing Then
+            uiThread = New Thread(Sub()
+                                      For Each action In work.GetConsumingEnumerable()
+                                          action()
+                                      Next
+                                  End Sub)
+            uiThread.IsBackground = True
+            uiThread.SetApartmentState(ApartmentState.STA)
+            uiThread.Start()
+        End If
         Dim failure As ExceptionDispatchInfo = Nothing
-        Dim thread As New Thread(Sub()
-                                     Dim ui As New Ui
-                                     Try
-                                         body(ui)
-                                     Catch ex As Exception
-                                         failure = ExceptionDispatchInfo.Capture(ex)
-                                     Finally
-                                         ui.watcher.Stop()
-                                         If ui.Form IsNot Nothing Then ui.Form.Dispose()
-                                     End Try
-                                 End Sub)
-        thread.SetApartmentState(ApartmentState.STA)
-        thread.Start()
-        thread.Join()
+        Dim finished As New ManualResetEventSlim()
+        work.Add(Sub()
+                     Dim ui As New Ui
+                     Try
+                         body(ui)
+                     Catch ex As Exception
+                         failure = ExceptionDispatchInfo.Capture(ex)
+                     Finally
+                         ui.watcher.Stop()
+                         If ui.Form IsNot Nothing Then ui.Form.Dispose()
+                         finished.Set()
+                     End Try
+                 End Sub)
+        finished.Wait()
         If failure IsNot Nothing Then failure.Throw()
     End Sub
 
