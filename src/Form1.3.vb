@@ -131,7 +131,7 @@ Partial Public Class Form1
 
                 sSql += "'" & sModuleType & "',"
                 sSql += "'" & Replace(sShipmentNumber, "'", "''") & "',"
-                sSql += lLineNumber
+                sSql &= lLineNumber
 
                 sSql += ")"
 

@@ -26,14 +26,14 @@ Partial Public Class Form1
                "WHERE     (ModuleID = '" & Replace(sFileNumber, "'", "''") & "') AND (ModuleType IN('FILE', 'MASTER'))"
 
             dt = clsUtils.OpenDataTable(sSql, False, "")
-            DgViewAttachment.DataSource = dt
 
             'ADD TO FORMAT DGVIEW COLUMNS DELETE "IMAGE" 
+            ' Added before the rows are bound, so that Mono gives its rows image cells too.
             If Not DgViewAttachment.Columns.Contains("delete") Then
                 Dim img As New DataGridViewImageColumn
 
                 ' A missing icon file throws here. The catch turns that into the returned message
-                ' and skips the column formatting below.
+X
                 Dim myImage As Image = Image.FromFile(System.AppDomain.CurrentDomain.BaseDirectory & "RecycleIcon.gif")
                 img.HeaderText = "Delete"
                 img.Name = "delete"
@@ -43,6 +43,7 @@ Partial Public Class Form1
                 DgViewAttachment.Columns.Add(CType(img, DataGridViewColumn))
 
             End If
+            DgViewAttachment.DataSource = dt
 
             With Me.DgViewAttachment
                 .AllowUserToAddRows = False
