@@ -33,7 +33,7 @@ Partial Public Class Form1
                 Dim img As New DataGridViewImageColumn
 
                 ' A missing icon file throws here. The catch turns that into the returned message
-X
+                ' and skips the binding and column formatting below.
                 Dim myImage As Image = Image.FromFile(System.AppDomain.CurrentDomain.BaseDirectory & "RecycleIcon.gif")
                 img.HeaderText = "Delete"
                 img.Name = "delete"
