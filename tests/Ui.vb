@@ -161,6 +161,6 @@ Public Class Ui
 
     ''' <summary>The page heights of a PDF made by Pdf, in order: 100 + the page's number there.</summary>
     Public Shared Function PageHeights(ByVal pdf As Byte()) As Integer()
-        Return Text.RegularExpressions.Regex.Matches(Text.Encoding.ASCII.GetString(pdf), "/MediaBox \[0 0 200 (\d+)\]").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) CInt(m.Groups(1).Value)).ToArray()
+        Return Text.RegularExpressions.Regex.Matches(Text.Encoding.ASCII.GetString(pdf), "/MediaBox \[0(?:\.0)? 0(?:\.0)? 200(?:\.0)? (\d+)(?:\.0)?\]").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) CInt(m.Groups(1).Value)).ToArray()
     End Function
 End Class
