@@ -85,7 +85,7 @@ Public Class Ui
         For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
             Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If text Is Nothing OrElse box.DialogResult <> DialogResult.None Then Continue For
-            Messages.Add(CStr(text.GetValue(box))) : Console.WriteLine("MSG: " & Messages.Last())
+            Messages.Add(CStr(text.GetValue(box)))
             box.DialogResult = Answer
         Next
     End Sub

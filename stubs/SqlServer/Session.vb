@@ -1,5 +1,6 @@
 ' Part of the SQL Server stand-in: one client connection, its TDS 7.4 messages (MS-TDS 2.2) and the
 ' PostgreSQL connection that runs its statements.
+Imports System.Data
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Text
@@ -257,11 +258,13 @@ Public Class Session
     ''' <summary>Runs a batch (or the statement of an RPC) on PostgreSQL and writes its results.</summary>
     Private Sub Batch(ByVal sql As String, ByVal parameters As List(Of NpgsqlParameter), ByVal reply As TokenWriter, ByVal inProc As Boolean)
         Dim doneToken As Byte = If(inProc, &HFF, &HFD)
-        sql = TSql.TakeSetOptions(sql, formatOnly, browse)
+        Dim trailing As String = Nothing
+        sql = TSql.TakeSetOptions(sql, formatOnly, browse, trailing)
         Dim translated = TSql.Translate(sql)
-        If Trace Then Console.Error.WriteLine("<< " & sql & vbLf & ">> " & translated & " " & String.Join(", ", If(parameters, New List(Of NpgsqlParameter)).Select(Function(p) p.ParameterName & "=" & Convert.ToString(p.Value))))
+        If Trace Then Console.Error.WriteLine("<< " & sql & If(browse, " (browse)", "") & If(formatOnly, " (format only)", "") & vbLf & ">> " & translated & " " & String.Join(", ", If(parameters, New List(Of NpgsqlParameter)).Select(Function(p) p.ParameterName & "=" & Convert.ToString(p.Value))))
         If translated.Trim() = "" Then
             reply.Done(doneToken, 0, 0)
+            TSql.TakeSetOptions(trailing, formatOnly, browse, Nothing)
             Return
         End If
         Dim names = ColumnNames(sql)
@@ -270,23 +273,27 @@ Public Class Session
             If transaction IsNot Nothing Then transaction.Save("statement")
             Using command As New NpgsqlCommand(translated, database, transaction)
                 If parameters IsNot Nothing Then command.Parameters.AddRange(parameters.ToArray())
-                Using reader = command.ExecuteReader()
+                Using reader = command.ExecuteReader(If(browse, CommandBehavior.KeyInfo, CommandBehavior.Default))
                     Dim results = 0
                     Do
                         If reader.FieldCount = 0 Then Continue Do
                         results += 1
                         Dim tables As New List(Of String)
                         Dim columns = Describe(reader, names, tables)
+                        Dim rows As New List(Of Object())
+                        While Not formatOnly AndAlso reader.Read()
+                            Dim values(reader.FieldCount - 1) As Object
+                            reader.GetValues(values)
+                            rows.Add(values)
+                        End While
+                        For i = 0 To columns.Count - 1
+                            Dim column = i
+                            columns(i).IsLong = columns(i).Kind = ColumnKind.Text AndAlso rows.Any(Function(r) Convert.ToString(r(column)).Length > 4000)
+                        Next
                         output.ColumnMetadata(columns)
                         If browse Then output.BrowseInfo(tables, columns)
-                        Dim rows = 0L
-                        Dim values(reader.FieldCount - 1) As Object
-                        While Not formatOnly AndAlso reader.Read()
-                            reader.GetValues(values)
-                            output.Row(columns, values)
-                            rows += 1
-                        End While
-                        output.Done(doneToken, TokenWriter.DoneMore Or If(formatOnly, 0, TokenWriter.DoneCount), rows)
+                        rows.ForEach(Sub(r) output.Row(columns, r))
+                        output.Done(doneToken, TokenWriter.DoneMore Or If(formatOnly, 0, TokenWriter.DoneCount), rows.Count)
                     Loop While reader.NextResult()
                     If results = 0 Then
                         output.Done(doneToken, If(reader.RecordsAffected >= 0, TokenWriter.DoneCount, 0), Math.Max(0, reader.RecordsAffected))
@@ -303,6 +310,7 @@ Public Class Session
             reply.Error(ex.Message)
             reply.Done(doneToken, TokenWriter.DoneError, 0)
         End Try
+        TSql.TakeSetOptions(trailing, formatOnly, browse, Nothing)
     End Sub
 
     ''' <summary>

@@ -5,14 +5,22 @@ Imports System.Text.RegularExpressions
 Public Module TSql
     Private Const Opts As RegexOptions = RegexOptions.IgnoreCase Or RegexOptions.Singleline
 
-    ''' <summary>Takes the browse-mode SET statements out of a batch, reporting what they set.</summary>
-    Public Function TakeSetOptions(ByVal sql As String, ByRef formatOnly As Boolean, ByRef browse As Boolean) As String
+    Private Const SetOption As String = "\bSET\s+(FMTONLY|NO_BROWSETABLE)\s+(ON|OFF)\s*;?"
+
+    ''' <summary>
+    ''' Takes the browse-mode SET statements out of a batch, reporting what those before its statement
+    ''' set; those after it (which undo them) are handed back, to be taken once the statement has run.
+    ''' </summary>
+    Public Function TakeSetOptions(ByVal sql As String, ByRef formatOnly As Boolean, ByRef browse As Boolean, ByRef trailing As String) As String
+        Dim tail = Regex.Match(sql, "(\s*" & SetOption & ")+\s*$", Opts)
+        trailing = If(tail.Success AndAlso tail.Index > 0, tail.Value, "")
+        If trailing <> "" Then sql = sql.Substring(0, tail.Index)
         Dim fmt = formatOnly, brw = browse
-        sql = Regex.Replace(sql, "\bSET\s+(FMTONLY|NO_BROWSETABLE)\s+(ON|OFF)\s*;?", Function(m As Match)
-                                                                                      Dim onOff = m.Groups(2).Value.ToUpperInvariant() = "ON"
-                                                                                      If m.Groups(1).Value.ToUpperInvariant() = "FMTONLY" Then fmt = onOff Else brw = onOff
-                                                                                      Return " "
-                                                                                  End Function, Opts)
+        sql = Regex.Replace(sql, SetOption, Function(m As Match)
+                                                Dim onOff = m.Groups(2).Value.ToUpperInvariant() = "ON"
+                                                If m.Groups(1).Value.ToUpperInvariant() = "FMTONLY" Then fmt = onOff Else brw = onOff
+                                                Return " "
+                                            End Function, Opts)
         formatOnly = fmt
         browse = brw
         Return sql

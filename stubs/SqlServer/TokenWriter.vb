@@ -21,6 +21,8 @@ Public Class ResultColumn
     Public BaseName As String
     Public IsKey As Boolean
     Public IsIdentity As Boolean
+    ''' <summary>Text longer than nvarchar(4000) holds, sent as nvarchar(max).</summary>
+    Public IsLong As Boolean
 End Class
 
 Public Class TokenWriter
@@ -123,7 +125,8 @@ Public Class TokenWriter
                 Case ColumnKind.DateTime : w.Write(New Byte() {&H6F, 8})
                 Case ColumnKind.Binary : w.Write(New Byte() {&HA5, &HFF, &HFF})
                 Case Else
-                    w.Write(New Byte() {&HE7, &HFF, &HFF})
+                    w.Write(CByte(&HE7))
+                    w.Write(If(c.IsLong, &HFFFFUS, 8000US))
                     w.Write(Collation)
             End Select
             BVarChar(c.Name)
@@ -171,10 +174,13 @@ Public Class TokenWriter
                         w.Write(CUInt(Math.Round(d.TimeOfDay.TotalMilliseconds * 0.3)))
                     End If
                 Case Else
-                    If isNull Then
+                    Dim bytes As Byte() = If(isNull, Nothing, If(TypeOf v Is Byte(), DirectCast(v, Byte()), Encoding.Unicode.GetBytes(Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))))
+                    If columns(i).Kind = ColumnKind.Text AndAlso Not columns(i).IsLong Then
+                        w.Write(If(isNull, &HFFFFUS, CUShort(bytes.Length)))
+                        If Not isNull Then w.Write(bytes)
+                    ElseIf isNull Then
                         w.Write(ULong.MaxValue)
                     Else
-                        Dim bytes As Byte() = If(TypeOf v Is Byte(), DirectCast(v, Byte()), Encoding.Unicode.GetBytes(Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))
                         w.Write(CULng(bytes.Length))
                         If bytes.Length > 0 Then
                             w.Write(bytes.Length)
