@@ -14,16 +14,16 @@ dotnet build "$ROOT/OutlookAttachment.slnx" -v q -nologo -clp:ErrorsOnly || retu
 # PostgreSQL, and the database with its schema and reference rows.
 pg_lsclusters -h | grep -q online || pg_ctlcluster "$(pg_lsclusters -h | awk 'NR==1{print $1}')" main start || return 1
 psql_admin() { su postgres -c "psql -v ON_ERROR_STOP=1 -q $*"; }
+psql_owner() { PGPASSWORD=outlookattachment psql -h 127.0.0.1 -U outlookattachment -d "$OA_DB" -v ON_ERROR_STOP=1 -q "$@"; }
 psql_admin "-tc \"SELECT 1 FROM pg_roles WHERE rolname = 'outlookattachment'\"" | grep -q 1 ||
     psql_admin "-c \"CREATE ROLE outlookattachment LOGIN PASSWORD 'outlookattachment'\""
 [ "${OA_FRESH_DB:-}" = 1 ] && psql_admin "-c 'DROP DATABASE IF EXISTS $OA_DB WITH (FORCE)'"
 if ! psql_admin "-tc \"SELECT 1 FROM pg_database WHERE datname = '$OA_DB'\"" | grep -q 1; then
     psql_admin "-c \"CREATE DATABASE $OA_DB OWNER outlookattachment\"" &&
     psql_admin "-c \"ALTER DATABASE $OA_DB SET search_path = dbo, public\"" &&
-    PGPASSWORD=outlookattachment psql -h 127.0.0.1 -U outlookattachment -d "$OA_DB" -v ON_ERROR_STOP=1 -q -f "$ROOT/db/schema.sql" || return 1
+    psql_owner -f "$ROOT/db/schema.sql" || return 1
 fi
-PGPASSWORD=outlookattachment psql -h 127.0.0.1 -U outlookattachment -d "$OA_DB" -v ON_ERROR_STOP=1 -q \
-    -v folder="$OA_FOLDER" -v jar="$ROOT/stubs/pdftools/bin/pdftools.jar" -f "$ROOT/db/data.sql" || return 1
+psql_owner -v folder="$OA_FOLDER" -v jar="$ROOT/stubs/pdftools/bin/pdftools.jar" -f "$ROOT/db/data.sql" || return 1
 # UnRAR starts WinRAR in the folder <AttachmentPath>\, which Windows reads as <AttachmentPath>; here
 # "\" is a name, so that folder is made inside it.
 mkdir -p "$OA_FOLDER/Mail/\\" "$OA_FOLDER/Split" "$OA_FOLDER/View/Attachments"
