@@ -485,7 +485,7 @@ Partial Public Class Form1
                         End If
 
                         SplitByChunks = ""
-                        For i = 120 To CInt(SplitToPage)
+                        For i = 121 To CInt(SplitToPage)
                             System.Threading.Thread.Sleep(500)
                             SplitFileName = Me.sFilesSplitPath & System.IO.Path.GetFileNameWithoutExtension(sFileName) & "_page" & i.ToString & ".pdf"
                             If System.IO.File.Exists(SplitFileName) = True Then

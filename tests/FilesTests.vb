@@ -127,7 +127,7 @@ Public Class FilesTests
                    Assert.Equal({"Upload Files Success"}, ui.Messages)
                    Dim rows = AttachmentTests.Attachments(11020)
                    Assert.Equal(Enumerable.Range(101, 120), Ui.PageHeights(CType(rows(0)("Body"), Byte())))
-                   Assert.Equal({220, 221, 222}, Ui.PageHeights(CType(rows(1)("Body"), Byte())))
+                   Assert.Equal({221, 222}, Ui.PageHeights(CType(rows(1)("Body"), Byte())))
                End Sub)
     End Sub
 End Class
