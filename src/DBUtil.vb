@@ -389,19 +389,22 @@ Public Class DBUtil
 
         SqlConn.Open()
 
-        For i = 0 To strSql.Length - 1
-            If strSql(i) <> "" Then
-                Da = New SqlDataAdapter(strSql(i), SqlConn)
-                ' -1 keeps the default command timeout.
-                If iTimeout <> -1 Then
-                    Da.SelectCommand.CommandTimeout = iTimeout
+        Try
+            For i = 0 To strSql.Length - 1
+                If strSql(i) <> "" Then
+                    Da = New SqlDataAdapter(strSql(i), SqlConn)
+                    ' -1 keeps the default command timeout.
+                    If iTimeout <> -1 Then
+                        Da.SelectCommand.CommandTimeout = iTimeout
+                    End If
+                    Da.Fill(objDs, strName(i))
                 End If
-                Da.Fill(objDs, strName(i))
-            End If
-        Next
+            Next
 
-        OpenDataSet = objDs
-        SqlConn.Close()
+            OpenDataSet = objDs
+        Finally
+            SqlConn.Close()
+        End Try
 
     End Function
 
@@ -417,27 +420,30 @@ Public Class DBUtil
 
         SqlConn.Open()
 
-        For i = 0 To strSql.Length - 1
-            If strSql(i) <> "" Then
-                Da = New SqlDataAdapter(strSql(i), SqlConn)
-                ' With False, filled rows stay in the Added state, so saving the table later
-                ' inserts them as new rows.
-                Da.AcceptChangesDuringFill = aAcceptChangesDuringFill
-                ' The timeout comes from the "QueryTimeOut" setting. A missing key converts to 0,
-                ' which means no limit; a non-numeric value throws.
-                Da.SelectCommand.CommandTimeout = ConfigurationSettings.AppSettings("QueryTimeOut")
-                Da.Fill(objDs, strName(i))
-            End If
-        Next
+        Try
+            For i = 0 To strSql.Length - 1
+                If strSql(i) <> "" Then
+                    Da = New SqlDataAdapter(strSql(i), SqlConn)
+                    ' With False, filled rows stay in the Added state, so saving the table later
+                    ' inserts them as new rows.
+                    Da.AcceptChangesDuringFill = aAcceptChangesDuringFill
+                    ' The timeout comes from the "QueryTimeOut" setting. A missing key converts to 0,
+                    ' which means no limit; a non-numeric value throws.
+                    Da.SelectCommand.CommandTimeout = ConfigurationSettings.AppSettings("QueryTimeOut")
+                    Da.Fill(objDs, strName(i))
+                End If
+            Next
 
-        OpenDataSet = objDs
-        SqlConn.Close()
+            OpenDataSet = objDs
+        Finally
+            SqlConn.Close()
+        End Try
 
         ' Dispose does not clear a DataSet's tables, so the returned object stays usable after
         ' this.
         objDs.Dispose()
         SqlConn.Dispose()
-        Da.Dispose()
+        If Not Da Is Nothing Then Da.Dispose()
 
     End Function
 
@@ -471,7 +477,7 @@ Public Class DBUtil
         Catch ex As SqlException
             Throw ex
         Finally
-            Da.Dispose()
+            If Not Da Is Nothing Then Da.Dispose()
         End Try
 
 
@@ -490,15 +496,18 @@ Public Class DBUtil
 
         SqlConn.Open()
 
-        For I = 0 To strSql.Length - 1
-            If strSql(I) <> "" Then
-                Dim da As New System.Data.Odbc.OdbcDataAdapter(strSql(I), SqlConn)
-                da.Fill(objDs, strName(I))
-            End If
-        Next
+        Try
+            For I = 0 To strSql.Length - 1
+                If strSql(I) <> "" Then
+                    Dim da As New System.Data.Odbc.OdbcDataAdapter(strSql(I), SqlConn)
+                    da.Fill(objDs, strName(I))
+                End If
+            Next
 
-        OpenSybaseDataSet = objDs
-        SqlConn.Close()
+            OpenSybaseDataSet = objDs
+        Finally
+            SqlConn.Close()
+        End Try
 
     End Function
 
@@ -528,18 +537,21 @@ Public Class DBUtil
 
         SqlConn.Open()
 
-        For I = 0 To strSql.Length - 1
-            If strSql(I) <> "" Then
-                Dim da As System.Data.Odbc.OdbcDataAdapter
-                da = New System.Data.Odbc.OdbcDataAdapter(strSql(I), SqlConn)
-                da.Fill(objDs, strName(I))
-                da.Dispose()
-            End If
-        Next
+        Try
+            For I = 0 To strSql.Length - 1
+                If strSql(I) <> "" Then
+                    Dim da As System.Data.Odbc.OdbcDataAdapter
+                    da = New System.Data.Odbc.OdbcDataAdapter(strSql(I), SqlConn)
+                    da.Fill(objDs, strName(I))
+                    da.Dispose()
+                End If
+            Next
 
-        OpenOracleDataSet = objDs
-        objDs.Dispose()
-        SqlConn.Close()
+            OpenOracleDataSet = objDs
+            objDs.Dispose()
+        Finally
+            SqlConn.Close()
+        End Try
 
 
     End Function
@@ -562,15 +574,18 @@ Public Class DBUtil
         End If
 
         SqlConn.Open()
-        SqlDa = New SqlDataAdapter(strSql, SqlConn)
-        If OoverwriteDefTimeOut = True Then
-            SqlDa.SelectCommand.CommandTimeout() = ConfigurationSettings.AppSettings("QueryTimeOut")
-        End If
-        SqlDa.Fill(objDt)
+        Try
+            SqlDa = New SqlDataAdapter(strSql, SqlConn)
+            If OoverwriteDefTimeOut = True Then
+                SqlDa.SelectCommand.CommandTimeout() = ConfigurationSettings.AppSettings("QueryTimeOut")
+            End If
+            SqlDa.Fill(objDt)
 
-        OpenDataTable = objDt
-        objDt.Dispose()
-        SqlConn.Close()
+            OpenDataTable = objDt
+            objDt.Dispose()
+        Finally
+            SqlConn.Close()
+        End Try
 
     End Function
 
@@ -600,26 +615,29 @@ Public Class DBUtil
 
         SqlConn.Open()
 
-        SqlCommand.CommandText = strSql
+        Try
+            SqlCommand.CommandText = strSql
 
-        SqlDa = New SqlDataAdapter(SqlCommand)
-        With SqlDa
-            ' SelectCommand is already SqlCommand at this point, so the connection and transaction
-            ' set here stay on it when it is reassigned below.
-            .SelectCommand.Connection = SqlConn
-            ' The select runs inside a transaction at the caller's isolation level. Nothing
-            ' commits it; it ends when the connection closes.
-            .SelectCommand.Transaction = SqlConn.BeginTransaction(IsolationLevel)
-            .SelectCommand = SqlCommand
-            .AcceptChangesDuringFill = aAcceptChangesDuringFill
-            .SelectCommand.CommandTimeout = ConfigurationSettings.AppSettings("QueryTimeOut")
-            .Fill(objDt)
-        End With
+            SqlDa = New SqlDataAdapter(SqlCommand)
+            With SqlDa
+                ' SelectCommand is already SqlCommand at this point, so the connection and transaction
+                ' set here stay on it when it is reassigned below.
+                .SelectCommand.Connection = SqlConn
+                ' The select runs inside a transaction at the caller's isolation level. Nothing
+                ' commits it; it ends when the connection closes.
+                .SelectCommand.Transaction = SqlConn.BeginTransaction(IsolationLevel)
+                .SelectCommand = SqlCommand
+                .AcceptChangesDuringFill = aAcceptChangesDuringFill
+                .SelectCommand.CommandTimeout = ConfigurationSettings.AppSettings("QueryTimeOut")
+                .Fill(objDt)
+            End With
 
-        OpenDataTable = objDt
-        objDt.Dispose()
-        SqlCommand.Dispose()
-        SqlConn.Close()
+            OpenDataTable = objDt
+            objDt.Dispose()
+            SqlCommand.Dispose()
+        Finally
+            SqlConn.Close()
+        End Try
         SqlConn.Dispose()
         SqlDa.Dispose()
 
@@ -637,14 +655,17 @@ Public Class DBUtil
 
         SqlConn.Open()
 
-        SqlDa = New SqlDataAdapter(strSql, SqlConn)
-        SqlDa.AcceptChangesDuringFill = aAcceptChangesDuringFill
-        SqlDa.SelectCommand.CommandTimeout = ConfigurationSettings.AppSettings("QueryTimeOut")
-        SqlDa.Fill(objDt)
+        Try
+            SqlDa = New SqlDataAdapter(strSql, SqlConn)
+            SqlDa.AcceptChangesDuringFill = aAcceptChangesDuringFill
+            SqlDa.SelectCommand.CommandTimeout = ConfigurationSettings.AppSettings("QueryTimeOut")
+            SqlDa.Fill(objDt)
 
-        OpenDataTable = objDt
-        objDt.Dispose()
-        SqlConn.Close()
+            OpenDataTable = objDt
+            objDt.Dispose()
+        Finally
+            SqlConn.Close()
+        End Try
         SqlConn.Dispose()
         SqlDa.Dispose()
 
@@ -660,12 +681,15 @@ Public Class DBUtil
         Dim OdbcConn As System.Data.Odbc.OdbcConnection = New System.Data.Odbc.OdbcConnection(getAccessDSN())
 
         OdbcConn.Open()
-        OdbcDa = New System.Data.Odbc.OdbcDataAdapter(strSql, OdbcConn)
-        OdbcDa.Fill(objDt)
+        Try
+            OdbcDa = New System.Data.Odbc.OdbcDataAdapter(strSql, OdbcConn)
+            OdbcDa.Fill(objDt)
 
-        OpenAccessDataTable = objDt
-        objDt.Dispose()
-        OdbcConn.Close()
+            OpenAccessDataTable = objDt
+            objDt.Dispose()
+        Finally
+            OdbcConn.Close()
+        End Try
 
     End Function
 
@@ -697,7 +721,7 @@ Public Class DBUtil
 
         Try
             OdbcDa.Update(DT)
-        Catch ex As SqlException
+        Catch ex As Exception
             AccessTrans.Rollback()
             SaveAccessDT = ex.Message
         Finally
@@ -716,12 +740,15 @@ Public Class DBUtil
         Dim SqlConn As New System.Data.Odbc.OdbcConnection(getSybaseDSN())
 
         SqlConn.Open()
-        Dim da As New System.Data.Odbc.OdbcDataAdapter(strSql, SqlConn)
-        da.Fill(objDt)
+        Try
+            Dim da As New System.Data.Odbc.OdbcDataAdapter(strSql, SqlConn)
+            da.Fill(objDt)
 
-        OpenSybaseDataTable = objDt
-        objDt.Dispose()
-        SqlConn.Close()
+            OpenSybaseDataTable = objDt
+            objDt.Dispose()
+        Finally
+            SqlConn.Close()
+        End Try
 
     End Function
 
@@ -784,11 +811,14 @@ Public Class DBUtil
 
         SqlConn.Open()
 
-        Dim Da As SqlDataAdapter = New SqlDataAdapter(strSql, SqlConn)
-        Da.Fill(objDs)
+        Try
+            Dim Da As SqlDataAdapter = New SqlDataAdapter(strSql, SqlConn)
+            Da.Fill(objDs)
 
-        OpenDataView = objDs.Tables(0).DefaultView
-        SqlConn.Close()
+            OpenDataView = objDs.Tables(0).DefaultView
+        Finally
+            SqlConn.Close()
+        End Try
 
     End Function
 
@@ -1003,7 +1033,7 @@ Public Class DBUtil
 
         Try
             SqlDa.Update(DT)
-        Catch ex As SqlException
+        Catch ex As Exception
             SqlTran.Rollback()
             SaveDT = ex.Message
         Finally
@@ -1042,7 +1072,7 @@ Public Class DBUtil
         Try
             SqlDa.Update(DT)
             Return ""
-        Catch ex As SqlException
+        Catch ex As Exception
             Return ex.Message
         Finally
         End Try
@@ -1075,7 +1105,7 @@ Public Class DBUtil
 
         Try
             SqlDa.Update(DT)
-        Catch ex As SqlException
+        Catch ex As Exception
             SqlTran.Rollback()
             SaveDT = ex.Message
         Finally
@@ -1114,7 +1144,7 @@ Public Class DBUtil
 
         Try
             SqlDa.Update(DT)
-        Catch ex As SqlException
+        Catch ex As Exception
             SqlTran.Rollback()
             SaveSybaseDT = ex.Message
         Finally

@@ -30,7 +30,7 @@ Partial Public Class Form1
                 strCurrentUser = oShell.ExpandEnvironmentStrings("%username%")
 
                 Me.UserID = GetUserID(strCurrentUser)
-                Me.UserDep = GetUserID(strCurrentUser)
+                Me.UserDep = GetUserDepartment(Me.UserID)
                 If Me.UserID = "" Then
                     Me.UserID = "58"
                 End If
@@ -148,7 +148,7 @@ Partial Public Class Form1
             oKey.Close()
 
             ' Unrar the download into its folder
-            Dim Options As String = " X  """ + filepath + """  " + WorkingDirectory
+            Dim Options As String = " X  """ + filepath + """  """ + WorkingDirectory + """"
 
             Dim myProcess As New System.Diagnostics.ProcessStartInfo
             myProcess.UseShellExecute = False
@@ -161,7 +161,7 @@ Partial Public Class Form1
             uproc.StartInfo = myProcess
             uproc.Start()
 
-            System.Threading.Thread.Sleep(500)
+            uproc.WaitForExit()
             ' Delete the RAR file now that we are done
             Kill(filepath)
 
@@ -378,7 +378,7 @@ Partial Public Class Form1
                 MsgBox("Select Files To Upload", MsgBoxStyle.Exclamation)
             End If
         Catch ex As Exception
-
+            MsgBox("Error Upload Files :" & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -421,7 +421,7 @@ Partial Public Class Form1
             Dim wr As StreamWriter = File.CreateText(sCmdPath & ".bat")
 
             oSplitCmd.Append("java -cp ")
-            oSplitCmd.Append(lsJARFilePath)
+            oSplitCmd.Append("""" & lsJARFilePath & """")
             oSplitCmd.Append(" Split ")
             oSplitCmd.Append("""" & (Me.sFilesSplitPath & sFileName).Replace("%", "%%") & """ ")
 
@@ -451,7 +451,8 @@ Partial Public Class Form1
 
                 Pages = CDbl(SplitToPage) - CDbl(SptitFromPage)
                 If CInt(Pages) > 120 Then
-                    Pages = CInt(120)
+                    ' The first part holds the first 120 pages of the range.
+                    Pages = CInt(SptitFromPage) + 119
                     MoreThanPageNumber = True
                 Else
                     Pages = SplitToPage
@@ -485,7 +486,7 @@ Partial Public Class Form1
                         End If
 
                         SplitByChunks = ""
-                        For i = 121 To CInt(SplitToPage)
+                        For i = CInt(Pages) + 1 To CInt(SplitToPage)
                             System.Threading.Thread.Sleep(500)
                             SplitFileName = Me.sFilesSplitPath & System.IO.Path.GetFileNameWithoutExtension(sFileName) & "_page" & i.ToString & ".pdf"
                             If System.IO.File.Exists(SplitFileName) = True Then

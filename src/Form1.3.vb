@@ -17,14 +17,14 @@ Partial Public Class Form1
                     sCurrentFile = sFilesPath & sShipmentNumber & "_" & sDocType
                     Dim str As StreamWriter = File.CreateText(sCurrentFile + ".bat")
                     CmdSql.Append("java -cp ")
-                    CmdSql.Append(lsJARFilePath)
+                    CmdSql.Append("""" + lsJARFilePath + """")
                     CmdSql.Append(" Concat ")
-                    CmdSql.Append(sCurrentFile + ".pdf ")
-                    CmdSql.Append(lsAppendFiles.Replace("$$$", " "))
+                    CmdSql.Append("""" + sCurrentFile + ".pdf"" ")
+                    CmdSql.Append("""" + lsAppendFiles.Replace("$$$", """ """) + """")
                     str.Write(CmdSql.ToString())
                     str.Flush()
                     str.Close()
-                    Shell(sCurrentFile + ".bat", AppWinStyle.Hide, True)
+                    Shell("""" + sCurrentFile + ".bat""", AppWinStyle.Hide, True)
                     Thread.Sleep(500)
                     If File.Exists(sCurrentFile + ".pdf") = True Then
                         File.Delete(sCurrentFile + ".bat")
@@ -140,10 +140,13 @@ Partial Public Class Form1
 
                     oVbFunctions.File2SqlBlob(sModuleType, sShipmentNumber, lLineNumber, sExsistFileName, False)
 
+                    sErrorMessage = ""
+                Else
+                    sErrorMessage = "Error occured during SaveFileToAttachment(3) : the file's content was not saved"
                 End If
+            Else
+                sErrorMessage = "Error occured during SaveFileToAttachment(2) : the attachment was not saved"
             End If
-
-            sErrorMessage = ""
 
         Catch ex As Exception
             sErrorMessage = "Error occured during SaveFileToAttachment(1) : " & ex.Message
@@ -329,6 +332,10 @@ Partial Public Class Form1
                     PicBoxPanel.PerformLayout()
                     currentPage = 0
 
+                    ' The file shown before is let go.
+                    PictureBox1.Image = Nothing
+                    If Not srcBmp Is Nothing Then srcBmp.Dispose()
+                    If Not fs Is Nothing Then fs.Close()
                     fs = File.Open(sFileWithPath, FileMode.Open, FileAccess.Read, FileShare.Read)
                     srcBmp = Bitmap.FromStream(fs)
                     totalPages = srcBmp.GetFrameCount(FrameDimension.Page) - 1
@@ -523,7 +530,7 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-
+            MsgBox("Error In Search :" & ex.Message, MsgBoxStyle.Critical)
         End Try
 
     End Sub

@@ -123,11 +123,12 @@ Partial Public Class Form1
 
                         If e.ColumnIndex = 0 Then
                             ' The offsets assume the delete column is either first or right after
-                            ' the four query columns. When it is first, +2 is LineNumber and +3 is
-                            ' FileName. Otherwise -3 and -2 reach the same two cells.
-                            errmsg = myVBfunc.DeleteAttachment("FILE", ShipmentNumber.Text, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex + 2).Value, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex + 3).Value)
+                            ' the four query columns. When it is first, +2 is LineNumber, +3 is
+                            ' FileName and +4 DocType. Otherwise -3, -2 and -1 reach the same cells.
+                            ' A Manifest row is deleted as MASTER, as it is opened.
+                            errmsg = myVBfunc.DeleteAttachment(IIf(DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex + 4).Value = "Manifest", "MASTER", "FILE"), ShipmentNumber.Text, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex + 2).Value, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex + 3).Value)
                         Else
-                            errmsg = myVBfunc.DeleteAttachment("FILE", ShipmentNumber.Text, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex - 3).Value, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex - 2).Value)
+                            errmsg = myVBfunc.DeleteAttachment(IIf(DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex - 1).Value = "Manifest", "MASTER", "FILE"), ShipmentNumber.Text, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex - 3).Value, DgViewAttachment.Rows(e.RowIndex).Cells(e.ColumnIndex - 2).Value)
                         End If
 
                         If errmsg <> "" Then
@@ -222,8 +223,8 @@ Partial Public Class Form1
     End Function
 
     ''' <summary>
-    ''' All of the setup is inside one Try with an empty Catch. A failure at any step skips every
-    ''' later step without a message.
+    ''' All of the setup is inside one Try. A failure at any step skips every later step, and its
+    ''' error is shown.
     ''' </summary>
     Public Sub InitContronl()
         Dim Sql As String
@@ -379,7 +380,7 @@ Partial Public Class Form1
             ' This raises the NumericUpDown default limit of 100.
             SplitNumToPage.Maximum = 1000
         Catch ex As Exception
-
+            MsgBox("Error In InitContronl :" & ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 

@@ -81,6 +81,11 @@ Partial Public Class Form1
     End Sub
     Private Sub bgw_SqlSearch_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgw_SqlSearch.RunWorkerCompleted
         EnableDisableAllControls(True)
+        ' A failed query is shown, and the grid keeps what it held.
+        If Not e.Error Is Nothing Then
+            MsgBox("Error In Search :" & e.Error.Message, MsgBoxStyle.Critical)
+            Exit Sub
+        End If
         ' The column is added only when absent, so repeated searches do not stack duplicate Select
         ' columns.
         If (Not DgView.Columns.Contains("chk")) Then
@@ -135,6 +140,11 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub bgw_Open_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgw_Open.RunWorkerCompleted
+        ' A failed query is shown, not the table of the look-up before.
+        If Not e.Error Is Nothing Then
+            MsgBox(m_sFieldName + " :" + m_sFieldValue + " " + e.Error.Message, MsgBoxStyle.Critical)
+            Exit Sub
+        End If
         Dim dt = m_shipmentDt
         ' m_shipmentDt must already be set here, because Rows.Count is read before the IsNothing
         ' test.

@@ -7,11 +7,11 @@ Imports Microsoft.ApplicationBlocks.Data
 '-- prj_ExchangeInterfaceOutlookAttachment.VBFunctions	 Reviewed on:  5/18/2010
 Public Class VBFunctions
     Public sFilesViewAttachPath As String = GetScalar("SELECT dbo.udf_AsistValue(2305696,'ViewAttachmentPath',2)")
-    Public Sub File2SqlBlob(ByVal sModuleType As String, ByVal sModuleId As String, ByVal iLineNumber As Integer, ByVal sFileName As String, Optional ByVal DeleteBlob As Boolean = False)
+    Public Sub File2SqlBlob(ByVal sModuleType As String, ByVal sModuleId As String, ByVal iLineNumber As Integer, ByVal sFileName As String, Optional ByVal DeleteBlob As Boolean = False, Optional ByVal iRetries As Integer = 3)
+        Dim fs As FileStream = Nothing
+        Dim cnn As SqlConnection = New SqlConnection(System.Configuration.ConfigurationSettings.AppSettings("AttachmentConnectionString"))
         Try
             Dim cmd As SqlCommand
-            Dim fs As FileStream
-            Dim cnn As SqlConnection = New SqlConnection(System.Configuration.ConfigurationSettings.AppSettings("AttachmentConnectionString"))
 
             If Not DeleteBlob Then
                 cmd = New SqlCommand("UPDATE tbl_Import_Attachment SET Body=@Picture WHERE ModuleType = @ModuleType AND ModuleID = @ModuleID AND  LineNumber = @LineNumber", cnn)
@@ -36,8 +36,12 @@ Public Class VBFunctions
             cmd.ExecuteNonQuery()
             cnn.Close()
         Catch ex As Exception
+            ' The file and connection are let go before the next try; the last failure is the caller's.
+            If Not fs Is Nothing Then fs.Close()
+            cnn.Close()
+            If iRetries = 0 Then Throw
             System.Threading.Thread.Sleep(1500)
-            File2SqlBlob(sModuleType, sModuleId, iLineNumber, sFileName, DeleteBlob)
+            File2SqlBlob(sModuleType, sModuleId, iLineNumber, sFileName, DeleteBlob, iRetries - 1)
         Finally
 
         End Try
@@ -106,7 +110,7 @@ Public Class VBFunctions
         Dim sSQL As String = "SELECT Body FROM tbl_Import_Attachment WHERE  ModuleType = @ModuleType AND ModuleId = @ModuleId AND  LineNumber = @LineNumber"
         Dim res As String
         Dim cmd As SqlCommand
-        Dim fs As FileStream
+        Dim fs As FileStream = Nothing
         Dim r() As Byte
         Dim filePath As String
 
@@ -114,7 +118,8 @@ Public Class VBFunctions
         cmd.Parameters.AddWithValue("@ModuleType", sModuleType)
         cmd.Parameters.AddWithValue("@ModuleId", sModuleId)
         cmd.Parameters.AddWithValue("@LineNumber", sLineNumber)
-        r = cmd.ExecuteScalar
+        ' A missing row or a null body leaves r Nothing, which the write below turns into "".
+        r = TryCast(cmd.ExecuteScalar, Byte())
         cnn.Close()
         Try
 
@@ -128,6 +133,7 @@ Public Class VBFunctions
         Catch ex As Exception
             res = ""
         Finally
+            If Not fs Is Nothing Then fs.Close()
             cmd.Dispose()
         End Try
         Return res

@@ -44,7 +44,16 @@ Public Class AttachmentTests
                    f.btnUploadFiles.PerformClick()
                    Dim second = Attachments(90010)(1)
                    Assert.Equal({"2", "REF-1", ""}, {second("LineNumber").ToString(), second("Reference").ToString(), second("PrintWith").ToString()})
+
+                   ' A body row left behind at the next line number: the upload is not reported a success.
+                   Ui.Sql("INSERT INTO tbl_Import_Attachment (ModuleType, ModuleID, LineNumber) VALUES ('FILE', '90010', 3)")
+                   Ui.Check(f.DocTypeCheckedListCommon, "Invoice")
+                   f.btnUploadFiles.PerformClick()
+                   Assert.StartsWith("Error Upload Files :", ui.Messages.Last())
                End Sub)
+        ' Storing a file that cannot be read gives up after a few tries.
+        Dim storing = Task.Run(Sub() Call New OutlookAttachment.VBFunctions().File2SqlBlob("FILE", "90010", 1, Ui.MailFolder & "gone.pdf"))
+        Assert.ThrowsAny(Of AggregateException)(Sub() storing.Wait(30000))
     End Sub
 
     <Fact>
@@ -72,6 +81,7 @@ Public Class AttachmentTests
     <Fact>
     Public Sub ClickingAnAttachmentWritesItBackAndDeleteRemovesIt()
         Ui.Shipment(92010, "92010001")
+        Ui.Shipment(92020, "92020001", waybillType:="MA")
         Dim invoice = Ui.Pdf(1)
         Ui.Mail("invoice.pdf", invoice)
         Ui.Run(Sub(ui)
@@ -93,6 +103,16 @@ Public Class AttachmentTests
                    Assert.Equal({"Upload Files Success", "Delete Attachment?", "Delete Attachment?", "Delete File Success"}, ui.Messages)
                    Assert.Equal(0, Ui.Rows("SELECT 1 FROM tbl_027_ModuleAttachments WHERE ModuleID = '92010' UNION ALL SELECT 1 FROM tbl_Import_Attachment WHERE ModuleID = '92010'").Count)
                    Assert.Equal(0, f.DgViewAttachment.Rows.Count)
+
+                   ' A Manifest of a master file is deleted as the MASTER attachment it was opened as.
+                   f.tcDocType.SelectedIndex = 1
+                   Ui.Check(f.DocTypeCheckedListAll, "Manifest")
+                   f.ShipmentNumber.Text = "92020"
+                   Ui.Check(f.FilesCheckedList, "invoice.pdf")
+                   f.btnUploadFiles.PerformClick()
+                   Assert.Equal("MASTER", Attachments(92020)(0)("ModuleType"))
+                   Ui.Raise(f.DgViewAttachment, "OnCellContentClick", New DataGridViewCellEventArgs(Column(f, "delete"), 0))
+                   Assert.Equal(0, Attachments(92020).Count)
                End Sub)
     End Sub
 
@@ -103,9 +123,11 @@ Public Class AttachmentTests
         Ui.Run(Sub(ui)
                    Dim f = Prepare(ui, 93010, "invoice.pdf")
                    f.btnUploadFiles.PerformClick()
+                   Ui.Sql("UPDATE tbl_Import_Attachment SET Body = NULL WHERE ModuleID = '93010'")
+                   Ui.Raise(f.DgViewAttachment, "OnCellContentClick", New DataGridViewCellEventArgs(Column(f, "FileName"), 0))
                    Ui.Sql("DELETE FROM tbl_Import_Attachment WHERE ModuleID = '93010'")
                    Ui.Raise(f.DgViewAttachment, "OnCellContentClick", New DataGridViewCellEventArgs(Column(f, "FileName"), 0))
-                   Assert.Equal({"Upload Files Success", "File Not Exsits"}, ui.Messages)
+                   Assert.Equal({"Upload Files Success", "File Not Exsits", "File Not Exsits"}, ui.Messages)
                End Sub)
     End Sub
 End Class

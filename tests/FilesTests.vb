@@ -118,16 +118,22 @@ Public Class FilesTests
     <Fact>
     Public Sub APageRangeAbove120PagesIsSavedInTwoParts()
         Ui.Shipment(11020, "11020001")
-        Ui.Mail("long.pdf", Ui.Pdf(122))
+        Ui.Mail("long.pdf", Ui.Pdf(253))
         Ui.Run(Sub(ui)
                    Dim f = AttachmentTests.Prepare(ui, 11020, "long.pdf")
                    f.SplitNumFromPage.Value = 1
                    f.SplitNumToPage.Value = 122
                    f.btnUploadFiles.PerformClick()
-                   Assert.Equal({"Upload Files Success"}, ui.Messages)
+                   Ui.Check(f.DocTypeCheckedListCommon, "Invoice")
+                   f.SplitNumFromPage.Value = 130
+                   f.SplitNumToPage.Value = 253
+                   f.btnUploadFiles.PerformClick()
+                   Assert.Equal({"Upload Files Success", "Upload Files Success"}, ui.Messages)
                    Dim rows = AttachmentTests.Attachments(11020)
                    Assert.Equal(Enumerable.Range(101, 120), Ui.PageHeights(CType(rows(0)("Body"), Byte())))
                    Assert.Equal({221, 222}, Ui.PageHeights(CType(rows(1)("Body"), Byte())))
+                   Assert.Equal(Enumerable.Range(230, 120), Ui.PageHeights(CType(rows(2)("Body"), Byte())))
+                   Assert.Equal({350, 351, 352, 353}, Ui.PageHeights(CType(rows(3)("Body"), Byte())))
                End Sub)
     End Sub
 End Class

@@ -131,6 +131,11 @@ Public Class HelperTests
         table.TableName = "values"
         Assert.Equal("", util.SaveDS(ds, {"values"}, {query}))
         Assert.Equal(1, util.OpenDataTable(query).Rows.Count)
+        ' A row deleted since it was read: the conflict is returned, not thrown.
+        Dim stale = util.OpenDataTable(query)
+        Assert.True(util.ExecuteSQL("DELETE FROM tbl_AssistTablesValues_new WHERE TableID = 77"))
+        stale.Rows(0)("FieldName1") = "late"
+        Assert.NotEqual("", util.SaveDT(stale, query))
 
         Dim result As Object = Nothing
         Dim parameters(9) As DBUtil.StructParametes

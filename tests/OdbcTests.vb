@@ -44,5 +44,9 @@ Public Class OdbcTests
         table.Rows.Add(88, "b", "two")
         Assert.Equal("", util.SaveSybaseDT(table, Scratch))
         Assert.Equal({"one", "two"}, util.OpenSybaseDataTable(Scratch & " ORDER BY AssistTableValueID").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(2))))
+        ' A row whose key is taken: the failure is returned, not thrown.
+        table.Rows.Add(88, "a", "again")
+        Assert.NotEqual("", util.SaveSybaseDT(table, Scratch))
+        Assert.NotEqual("", util.SaveAccessDT(table, Scratch))
     End Sub
 End Class

@@ -108,6 +108,11 @@ Public Class ShipmentTests
                    Ui.PressEnter(f.ShipmentNumber)
                    ui.WaitFor(Function() ui.Messages.Count = 2, "the look-up")
                    Assert.Equal({"Invalid File Number", "ShipmentNumber :59999 Not Exsist"}, ui.Messages)
+                   ' A number the database cannot take: its error is shown, not the last result.
+                   f.ShipmentNumber.Text = "1.5"
+                   Ui.PressEnter(f.ShipmentNumber)
+                   ui.WaitFor(Function() ui.Messages.Count = 3, "the failed look-up")
+                   Assert.DoesNotContain("Not Exsist", ui.Messages(2))
                End Sub)
     End Sub
 

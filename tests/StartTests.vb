@@ -28,6 +28,17 @@ Public Class StartTests
             Ui.Sql("DELETE FROM tbl_Admin_Users_Department WHERE UserId = 7")
             Ui.Sql("DELETE FROM tbl_Admin_Users WHERE UserId = 7")
         End Try
+        ' A set-up step that fails is told, not passed over.
+        Dim icon = AppDomain.CurrentDomain.BaseDirectory & "ImgNextPage.jpg"
+        File.Move(icon, icon & ".away")
+        Try
+            Ui.Run(Sub(ui)
+                       ui.Open()
+                       Assert.StartsWith("Error In InitContronl :", Assert.Single(ui.Messages))
+                   End Sub)
+        Finally
+            File.Move(icon & ".away", icon)
+        End Try
     End Sub
 
     <Fact>

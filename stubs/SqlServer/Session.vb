@@ -296,7 +296,7 @@ Public Class Session
                         output.Done(doneToken, TokenWriter.DoneMore Or If(formatOnly, 0, TokenWriter.DoneCount), rows.Count)
                     Loop While reader.NextResult()
                     If results = 0 Then
-                        output.Done(doneToken, If(reader.RecordsAffected >= 0, TokenWriter.DoneCount, 0), Math.Max(0, reader.RecordsAffected))
+                        output.Done(doneToken, If(reader.RecordsAffected >= 0, TokenWriter.DoneCount, 0), Math.Max(0, reader.RecordsAffected), 0)
                     Else
                         output.Done(doneToken, 0, 0)
                     End If

@@ -97,11 +97,14 @@ Public Class TokenWriter
                      End Sub)
     End Sub
 
-    ''' <summary>DONE (&amp;HFD), DONEPROC (&amp;HFE) or DONEINPROC (&amp;HFF).</summary>
-    Public Sub Done(ByVal token As Byte, ByVal status As Integer, ByVal count As Long)
+    ''' <summary>
+    ''' DONE (&amp;HFD), DONEPROC (&amp;HFE) or DONEINPROC (&amp;HFF). Mono's SqlClient ignores the row count
+    ''' when the current command is a SELECT (&amp;HC1).
+    ''' </summary>
+    Public Sub Done(ByVal token As Byte, ByVal status As Integer, ByVal count As Long, Optional ByVal command As UShort = &HC1)
         w.Write(token)
         w.Write(CUShort(status))
-        w.Write(CUShort(&HC1))
+        w.Write(command)
         w.Write(count)
     End Sub
 
