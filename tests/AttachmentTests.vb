@@ -108,7 +108,6 @@ Public Class AttachmentTests
                    f.tcDocType.SelectedIndex = 1
                    Ui.Check(f.DocTypeCheckedListAll, "Manifest")
                    f.ShipmentNumber.Text = "92020"
-                   Ui.Check(f.FilesCheckedList, "invoice.pdf")
                    f.btnUploadFiles.PerformClick()
                    Assert.Equal("MASTER", Attachments(92020)(0)("ModuleType"))
                    Ui.Raise(f.DgViewAttachment, "OnCellContentClick", New DataGridViewCellEventArgs(Column(f, "delete"), 0))
