@@ -443,10 +443,10 @@ Partial Public Class Form1
     End Function
 
     ''' <summary>
-    ''' Handles the btnPrevPage click: steps back one frame and stops at frame 0. srcBmp must hold
-    ''' an image before the page buttons are shown. InitContronl starts them hidden.
+    ''' Steps back one frame and stops at frame 0. srcBmp must hold an image before the page
+    ''' buttons are shown. InitContronl starts them hidden.
     ''' </summary>
-    Private Sub btnNextPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPrevPage.Click
+    Private Sub btnPrevPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPrevPage.Click
         If currentPage > 0 Then
             currentPage -= 1
             srcBmp.SelectActiveFrame(FrameDimension.Page, currentPage)
@@ -456,10 +456,10 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Handles the btnNextPage click. Refresh is needed because the PictureBox keeps the same
-    ''' Bitmap object and only its active frame changed.
+    ''' Refresh is needed because the PictureBox keeps the same Bitmap object and only its active
+    ''' frame changed.
     ''' </summary>
-    Private Sub btnPrevPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.Click
+    Private Sub btnNextPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.Click
         If currentPage < totalPages Then
             currentPage += 1
             srcBmp.SelectActiveFrame(FrameDimension.Page, currentPage)
@@ -496,7 +496,7 @@ Partial Public Class Form1
     ''' not recurse. The code comes from SelectedItem, not e.Index, so it relies on the selection
     ''' being the item being checked.
     ''' </summary>
-    Private Sub DocTypeCheckedList_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles DocTypeCheckedListCommon.ItemCheck
+    Private Sub DocTypeCheckedListCommon_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles DocTypeCheckedListCommon.ItemCheck
         Try
             If e.NewValue = CheckState.Checked Then
 
@@ -560,7 +560,7 @@ Partial Public Class Form1
     ''' acts on the current state. IndexOf matches text, so with duplicate names it finds the first
     ''' one.
     ''' </summary>
-    Private Sub DocTypeCheckedList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DocTypeCheckedListCommon.Click
+    Private Sub DocTypeCheckedListCommon_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DocTypeCheckedListCommon.Click
         Dim clickedItem As String
         Dim clickedItemIndex As Integer
         Dim itemIndex As Integer

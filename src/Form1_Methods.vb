@@ -431,7 +431,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub DocTypeCheckedList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DocTypeCheckedListCommon.SelectedIndexChanged
+    Private Sub DocTypeCheckedListCommon_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DocTypeCheckedListCommon.SelectedIndexChanged
         PrintWithAction()
     End Sub
 
