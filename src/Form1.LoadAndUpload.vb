@@ -405,7 +405,7 @@ Partial Public Class Form1
         Dim SplitFileName As String
         Dim SplitByChunks As String = ""
         Dim MoreThanPageNumber As Boolean = False
-        Dim sDestFile As String = ""
+        Dim sErrorMessage As String = ""
         Dim Res As String = ""
 
         Try
@@ -475,14 +475,14 @@ Partial Public Class Form1
                     If SplitByChunks <> "" Then
 
                         If SplitByChunks.IndexOf("$$$") > -1 Then
-                            sDestFile = UnionFiles(SplitByChunks, Me.ShipmentNumber.Text, Me.sDocType)
-                            If sDestFile = "" Then
+                            sErrorMessage = UnionFiles(SplitByChunks, Me.ShipmentNumber.Text, Me.sDocType)
+                            If sErrorMessage = "" Then
 
-                                sDestFile = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, Me.ShipmentNumber.Text & "_" & Me.sDocType & ".pdf", GetReferenceDbValue(), "", Me.GetSelectedPrintWithValue)
+                                sErrorMessage = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, Me.ShipmentNumber.Text & "_" & Me.sDocType & ".pdf", GetReferenceDbValue(), "", Me.GetSelectedPrintWithValue)
 
                             End If
                         Else
-                            sDestFile = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, System.IO.Path.GetFileName(SplitByChunks), GetReferenceDbValue(), Me.sFilesSplitPath, Me.GetSelectedPrintWithValue)
+                            sErrorMessage = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, System.IO.Path.GetFileName(SplitByChunks), GetReferenceDbValue(), Me.sFilesSplitPath, Me.GetSelectedPrintWithValue)
                         End If
 
                         SplitByChunks = ""
@@ -507,12 +507,12 @@ Partial Public Class Form1
             If SplitByChunks <> "" Then
 
                 If SplitByChunks.IndexOf("$$$") > -1 Then
-                    sDestFile = UnionFiles(SplitByChunks, Me.ShipmentNumber.Text, Me.sDocType)
-                    If sDestFile = "" Then
-                        sDestFile = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, Me.ShipmentNumber.Text & "_" & Me.sDocType & ".pdf", GetReferenceDbValue(), "", Me.GetSelectedPrintWithValue)
+                    sErrorMessage = UnionFiles(SplitByChunks, Me.ShipmentNumber.Text, Me.sDocType)
+                    If sErrorMessage = "" Then
+                        sErrorMessage = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, Me.ShipmentNumber.Text & "_" & Me.sDocType & ".pdf", GetReferenceDbValue(), "", Me.GetSelectedPrintWithValue)
                     End If
                 Else
-                    sDestFile = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, System.IO.Path.GetFileName(SplitByChunks), GetReferenceDbValue(), Me.sFilesSplitPath, Me.GetSelectedPrintWithValue)
+                    sErrorMessage = SaveFileToAttachment(Me.ShipmentNumber.Text, Me.sDocType, System.IO.Path.GetFileName(SplitByChunks), GetReferenceDbValue(), Me.sFilesSplitPath, Me.GetSelectedPrintWithValue)
                 End If
 
             End If
@@ -528,7 +528,7 @@ Partial Public Class Form1
                 System.IO.File.Delete(Me.sFilesPath & Me.ShipmentNumber.Text & "_" & Me.sDocType & ".pdf")
             End If
 
-            Res = sDestFile
+            Res = sErrorMessage
             Return Res
         Catch ex As Exception
             Res = "Error SplitPDF In " + ex.Message

@@ -7,29 +7,29 @@ Partial Public Class Form1
 
     Private Function UnionFiles(ByVal lsAppendFiles As String, ByVal sShipmentNumber As String, ByVal sDocType As String) As String
         Dim sCurrentFile As String = ""
-        Dim sdata As String = ""
+        Dim sErrorMessage As String = ""
 
         Try
             If lsAppendFiles <> "" Then
 
                 If lsAppendFiles.Split("$").Length > 1 Then
-                    Dim CmdSql As New System.Text.StringBuilder
+                    Dim oConcatCmd As New System.Text.StringBuilder
                     sCurrentFile = sFilesPath & sShipmentNumber & "_" & sDocType
-                    Dim str As StreamWriter = File.CreateText(sCurrentFile + ".bat")
-                    CmdSql.Append("java -cp ")
-                    CmdSql.Append("""" + lsJARFilePath + """")
-                    CmdSql.Append(" Concat ")
-                    CmdSql.Append("""" + sCurrentFile + ".pdf"" ")
-                    CmdSql.Append("""" + lsAppendFiles.Replace("$$$", """ """) + """")
-                    str.Write(CmdSql.ToString())
-                    str.Flush()
-                    str.Close()
+                    Dim wr As StreamWriter = File.CreateText(sCurrentFile + ".bat")
+                    oConcatCmd.Append("java -cp ")
+                    oConcatCmd.Append("""" + lsJARFilePath + """")
+                    oConcatCmd.Append(" Concat ")
+                    oConcatCmd.Append("""" + sCurrentFile + ".pdf"" ")
+                    oConcatCmd.Append("""" + lsAppendFiles.Replace("$$$", """ """) + """")
+                    wr.Write(oConcatCmd.ToString())
+                    wr.Flush()
+                    wr.Close()
                     Shell("""" + sCurrentFile + ".bat""", AppWinStyle.Hide, True)
                     Thread.Sleep(500)
                     If File.Exists(sCurrentFile + ".pdf") = True Then
                         File.Delete(sCurrentFile + ".bat")
                     Else
-                        sdata = "Union PDF File Not Found"
+                        sErrorMessage = "Union PDF File Not Found"
                     End If
 
                 End If
@@ -37,9 +37,9 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-            sdata = ex.Message
+            sErrorMessage = ex.Message
         End Try
-        Return sdata
+        Return sErrorMessage
 
     End Function
 
@@ -536,14 +536,14 @@ Partial Public Class Form1
     End Sub
 
     Private Sub txtImporterCode_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txtImporterCode.KeyDown
-        Dim stbuxter() As String
+        Dim sImporterParts() As String
 
         If txtImporterCode.Text.IndexOf("-(") > -1 Then
 
-            stbuxter = txtImporterCode.Text.Split("-")
+            sImporterParts = txtImporterCode.Text.Split("-")
 
-            If stbuxter.Length > 0 Then
-                txtImporterName.Text = stbuxter(stbuxter.Length - 1).Replace(")", "").Replace("(", "")
+            If sImporterParts.Length > 0 Then
+                txtImporterName.Text = sImporterParts(sImporterParts.Length - 1).Replace(")", "").Replace("(", "")
             Else
                 txtImporterName.Text = ""
             End If
