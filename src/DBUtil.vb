@@ -28,8 +28,7 @@ Public Class DBUtil
 
 
     Public Function mik(ByVal a As String) As String
-        Dim b As String = a
-        Return b
+        Return a
     End Function
 
     ''' <summary>
@@ -55,8 +54,7 @@ Public Class DBUtil
     End Function
 
     Public Function getSybaseDSN() As String
-        Dim a As String = ConfigurationSettings.AppSettings.Item("SybaseConnectionString")
-        Return a
+        Return ConfigurationSettings.AppSettings.Item("SybaseConnectionString")
     End Function
 
     Public Function getExportDRPDSN() As String
@@ -84,13 +82,11 @@ Public Class DBUtil
     End Function
 
     Public Function getDocScanDSN() As String
-        Dim a As String = ConfigurationSettings.AppSettings.Item("DocScanConnectionString")
-        Return a
+        Return ConfigurationSettings.AppSettings.Item("DocScanConnectionString")
     End Function
 
     Public Function getExporterDocScanDSN() As String
-        Dim a As String = ConfigurationSettings.AppSettings.Item("ExporterDocumentsConnectionString")
-        Return a
+        Return ConfigurationSettings.AppSettings.Item("ExporterDocumentsConnectionString")
     End Function
 
     Public Function getFCInfoDSN() As String
@@ -106,8 +102,7 @@ Public Class DBUtil
 #End Region
 
     Public Function getFedexDSN() As String
-        Dim a As String = ConfigurationSettings.AppSettings.Item("FedexNTSql")
-        Return a
+        Return ConfigurationSettings.AppSettings.Item("FedexNTSql")
     End Function
 
     ''' <summary>

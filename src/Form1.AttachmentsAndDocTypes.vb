@@ -40,7 +40,7 @@ Partial Public Class Form1
                 img.Width = 45
                 img.Image = myImage
 
-                DgViewAttachment.Columns.Add(CType(img, DataGridViewColumn))
+                DgViewAttachment.Columns.Add(img)
 
             End If
             DgViewAttachment.DataSource = dt
@@ -483,7 +483,7 @@ Partial Public Class Form1
     Public Function GetScalar(ByVal lSsql As String) As String
 
         Try
-            Return CType(SqlHelper.ExecuteScalar(clsUtils.getDSN(""), CommandType.Text, lSsql), String)
+            Return SqlHelper.ExecuteScalar(clsUtils.getDSN(""), CommandType.Text, lSsql)
         Catch ex As Exception
             Return ""
         End Try

@@ -17,7 +17,6 @@ Partial Public Class Form1
         Dim i As Integer
         Dim FilesCount As Integer = 0
         Dim strCurrentUser As String
-        Dim Drv As System.IO.DriveInfo
 
         Try
 
@@ -72,8 +71,6 @@ Partial Public Class Form1
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
-        Finally
-            Drv = Nothing
         End Try
 
 

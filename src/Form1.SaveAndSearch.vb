@@ -83,7 +83,6 @@ Partial Public Class Form1
 
             If Not File.Exists(sExsistFileName) Then
                 sErrorMessage = "File : " & sExsistFileName & " not found"
-                sErrorMessage = "File : " & sExsistFileName & " not found"
                 Exit Try
             End If
 
