@@ -1,4 +1,4 @@
-''' <summary>Jobs 9, 12 and 13: uploading one file, opening and deleting attachments.</summary>
+''' <summary>Uploading one file, opening and deleting attachments.</summary>
 Public Class AttachmentTests
 
     ''' <summary>Opens the form on a file with doc type Invoice checked and the named mails checked.</summary>

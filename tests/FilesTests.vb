@@ -1,6 +1,6 @@
 Imports System.Drawing.Imaging
 
-''' <summary>Jobs 8, 10 and 11: previewing mails, merging several into one PDF, and page ranges.</summary>
+''' <summary>Previewing mails, merging several into one PDF, and page ranges.</summary>
 Public Class FilesTests
 
     Private Shared Function CurrentPage(ByVal f As OutlookAttachment.Form1) As Integer

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports OutlookAttachment
 
-''' <summary>Jobs 14 to 20: version, reference length, closing, and the public helpers.</summary>
+''' <summary>Version, reference length, closing, and the public helpers.</summary>
 Public Class HelperTests
 
     <Fact>

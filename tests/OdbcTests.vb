@@ -1,7 +1,7 @@
 Imports System.Data.Odbc
 Imports OutlookAttachment
 
-''' <summary>Job 20: DBUtil on its ODBC sources, here the PostgreSQL database through unixODBC.</summary>
+''' <summary>DBUtil on its ODBC sources, here the PostgreSQL database through unixODBC.</summary>
 Public Class OdbcTests
     Private Const Doc As String = "SELECT FieldName1 FROM tbl_AssistTablesValues_new WHERE TableID = 699 AND AssistTableValueID = '5'"
     Private Const Scratch As String = "SELECT TableID, AssistTableValueID, FieldName1 FROM tbl_AssistTablesValues_new WHERE TableID = 88"

@@ -1,4 +1,4 @@
-''' <summary>Jobs 3 to 7: finding a shipment file and choosing what to attach to it.</summary>
+''' <summary>Finding a shipment file and choosing what to attach to it.</summary>
 Public Class ShipmentTests
 
     Private Shared Sub Search(ByVal ui As Ui)

@@ -1,4 +1,4 @@
-''' <summary>Jobs 1 and 2: the window's start and the mails waiting to be attached.</summary>
+''' <summary>The window's start and the mails waiting to be attached.</summary>
 Public Class StartTests
 
     <Fact>
