@@ -255,7 +255,6 @@ Partial Public Class Form1
             ' shows the dialog with whatever was read.
             asm = Reflection.Assembly.GetExecutingAssembly
             version = asm.GetName.Version.ToString()
-            asm = Reflection.Assembly.GetExecutingAssembly
             attrType = GetType(Reflection.AssemblyDescriptionAttribute)
             If Attribute.IsDefined(Reflection.Assembly.GetExecutingAssembly, attrType) Then
 
