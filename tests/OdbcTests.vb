@@ -48,5 +48,13 @@ Public Class OdbcTests
         table.Rows.Add(88, "a", "again")
         Assert.NotEqual("", util.SaveSybaseDT(table, Scratch))
         Assert.NotEqual("", util.SaveAccessDT(table, Scratch))
+        ' An update and a delete: the command builder needs the text key column.
+        table = util.OpenAccessDataTable(Scratch & " AND AssistTableValueID = 'b'")
+        table.Rows(0)(2) = "deux"
+        Assert.Equal("", util.SaveAccessDT(table, Scratch))
+        Dim data = util.OpenSybaseDataSet({Scratch & " AND AssistTableValueID = 'a'"}, {"scratch"})
+        data.Tables("scratch").Rows(0).Delete()
+        Assert.Equal("", util.SaveSybaseDS(data, {"scratch"}, {Scratch}))
+        Assert.Equal({"deux"}, util.OpenSybaseDataTable(Scratch).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(2))))
     End Sub
 End Class
