@@ -10,6 +10,10 @@ Public Class OdbcTests
         Return CStr(table.Rows(0)(0))
     End Function
 
+    Private Shared Function Names(ByVal table As DataTable) As IEnumerable(Of String)
+        Return table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(2)))
+    End Function
+
     <Fact>
     Public Sub DBUtilReadsItsOdbcSources()
         Dim util As New DBUtil
@@ -43,7 +47,7 @@ Public Class OdbcTests
         Dim table = util.OpenSybaseDataTable(Scratch)
         table.Rows.Add(88, "b", "two")
         Assert.Equal("", util.SaveSybaseDT(table, Scratch))
-        Assert.Equal({"one", "two"}, util.OpenSybaseDataTable(Scratch & " ORDER BY AssistTableValueID").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(2))))
+        Assert.Equal({"one", "two"}, Names(util.OpenSybaseDataTable(Scratch & " ORDER BY AssistTableValueID")))
         ' A row whose key is taken: the failure is returned, not thrown.
         table.Rows.Add(88, "a", "again")
         Assert.NotEqual("", util.SaveSybaseDT(table, Scratch))
@@ -55,6 +59,6 @@ Public Class OdbcTests
         Dim data = util.OpenSybaseDataSet({Scratch & " AND AssistTableValueID = 'a'"}, {"scratch"})
         data.Tables("scratch").Rows(0).Delete()
         Assert.Equal("", util.SaveSybaseDS(data, {"scratch"}, {Scratch}))
-        Assert.Equal({"deux"}, util.OpenSybaseDataTable(Scratch).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(2))))
+        Assert.Equal({"deux"}, Names(util.OpenSybaseDataTable(Scratch)))
     End Sub
 End Class
