@@ -56,6 +56,7 @@ Public Class OdbcTests
         table = util.OpenAccessDataTable(Scratch & " AND AssistTableValueID = 'b'")
         table.Rows(0)(2) = "deux"
         Assert.Equal("", util.SaveAccessDT(table, Scratch))
+        Assert.Equal({"one", "deux"}, Names(util.OpenSybaseDataTable(Scratch & " ORDER BY AssistTableValueID")))
         Dim data = util.OpenSybaseDataSet({Scratch & " AND AssistTableValueID = 'a'"}, {"scratch"})
         data.Tables("scratch").Rows(0).Delete()
         Assert.Equal("", util.SaveSybaseDS(data, {"scratch"}, {Scratch}))
